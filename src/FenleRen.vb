@@ -456,7 +456,7 @@ Public Module FenleRen
         DirList = Directory.GetDirectories(SourceDir)
         For Idx = 0 To DirList.GetUpperBound(0)
             ' Get name of current directory
-            Pos = DirList(Idx).LastIndexOf("\")
+            Pos = DirList(Idx).LastIndexOf(Path.DirectorySeparatorChar)
             ParentDir = DirList(Idx).Substring(Pos + 1, DirList(Idx).Length - (Pos + 1))
             Directory.CreateDirectory(DestDir & ParentDir)
             ' Since we know the folder is there, copy files from it
@@ -469,7 +469,7 @@ Public Module FenleRen
 
         If Ctr = 0 Then Ctr = 1
         For Idx = 0 To FileList.GetUpperBound(0)
-            Pos = FileList(Idx).LastIndexOf("\")
+            Pos = FileList(Idx).LastIndexOf(Path.DirectorySeparatorChar)
             CurFile = FileList(Idx).Substring(Pos + 1, FileList(Idx).Length - (Pos + 1))
             Try
                 File.Copy(FileList(Idx), DestDir & CurFile, OverWrite)
