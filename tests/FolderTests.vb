@@ -25,4 +25,35 @@ Public Class FolderTests
         Assert.True(GtRecursiveCopyFiles(Source, Destination, True))
         Assert.Equal(Tree(Source), Tree(Destination))
     End Sub
+
+    <Fact>
+    Public Sub GtGetFolderSizeWithAndWithoutSubFolders()
+        Assert.Equal(10L, GtGetFolderSize(Source))
+        Assert.Equal(3L, GtGetFolderSize(Source, False))
+    End Sub
+
+    <Fact>
+    Public Sub GtDeleteFolderRecursiveRemovesTheTree()
+        Assert.True(GtDeleteFolderRecursive(New DirectoryInfo(Source)))
+        Assert.False(Directory.Exists(Source))
+    End Sub
+
+    <Fact>
+    Public Sub WriteLineToLogAppendsATimestampedLineInMyDocuments()
+        Dim OldName As String = LogFileFileName
+        LogFileFileName = "fenleren-test-" & Guid.NewGuid().ToString("N") & ".txt"
+        Dim LogFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), LogFileFileName)
+        Try
+            WriteLineToLog("first")
+            WriteLineToLog("second")
+            Dim Lines() As String = File.ReadAllLines(LogFile)
+            Assert.Equal(2, Lines.Length)
+            Dim Parts() As String = Lines(1).Split({" -- "}, StringSplitOptions.None)
+            Assert.Equal("second", Parts(1))
+            Assert.InRange(DateTime.Parse(Parts(0)), Now.AddMinutes(-1), Now.AddMinutes(1))
+        Finally
+            File.Delete(LogFile)
+            LogFileFileName = OldName
+        End Try
+    End Sub
 End Class
