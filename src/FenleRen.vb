@@ -460,7 +460,9 @@ Public Module FenleRen
             ParentDir = DirList(Idx).Substring(Pos + 1, DirList(Idx).Length - (Pos + 1))
             Directory.CreateDirectory(DestDir & ParentDir)
             ' Since we know the folder is there, copy files from it
-            GtRecursiveCopyFiles(DirList(Idx), DestDir & ParentDir, OverWrite)
+            If (Not GtRecursiveCopyFiles(DirList(Idx), DestDir & ParentDir, OverWrite)) Then
+                GtRecursiveCopyFiles = False
+            End If
         Next
 
         ' Then, copy files from the current directory
@@ -495,7 +497,7 @@ Public Module FenleRen
     End Function
 
     Public Function GtScanPort(ByVal Host As String, ByVal Port As Integer) As Boolean
-        Dim tmpSocket As Socket
+        Dim tmpSocket As Socket = Nothing
         Dim tmpIPe As IPEndPoint
         Dim tmpResult As Boolean = False
         Try
@@ -508,6 +510,8 @@ Public Module FenleRen
             End With
             tmpResult = tmpSocket.Connected
         Catch myException As Exception
+        Finally
+            If tmpSocket IsNot Nothing Then tmpSocket.Close()
         End Try
         Return tmpResult
     End Function
@@ -520,6 +524,7 @@ Public Module FenleRen
         Try
             httpReq = System.Net.WebRequest.Create(webAddr)
             httpRes = httpReq.GetResponse()
+            httpRes.Close()
             GtWebSiteIsAvailable = True
         Catch myException As Exception
             GtWebSiteIsAvailable = False
@@ -546,7 +551,7 @@ Public Module FenleRen
     End Function
 
     Public Function GtvScrollBarsVisable(ByRef MyListView As System.Windows.Forms.ListView) As Boolean
-        If (GetWindowLong(MyListView.Handle, -16) And &H200000) = 0 Then
+        If (GetWindowLong(MyListView.Handle, -16) And &H200000) <> 0 Then
             Return True
         Else
             Return False

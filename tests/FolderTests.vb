@@ -24,6 +24,8 @@ Public Class FolderTests
         Dim Destination As String = Path.Combine(Root, "dst")
         Assert.True(GtRecursiveCopyFiles(Source, Destination, True))
         Assert.Equal(Tree(Source), Tree(Destination))
+        File.Delete(Path.Combine(Destination, "a.txt"))
+        Assert.False(GtRecursiveCopyFiles(Source, Destination, False))
     End Sub
 
     <Fact>

@@ -28,12 +28,14 @@ Public Class NetworkTests
         Dim Listener As New HttpListener()
         Listener.Prefixes.Add(Url)
         Listener.Start()
-        Listener.BeginGetContext(Sub(Result)
-                                     Dim Context As HttpListenerContext = Listener.EndGetContext(Result)
-                                     Context.Response.StatusCode = 200
-                                     Context.Response.Close()
-                                 End Sub, Nothing)
-        Assert.True(GtWebSiteIsAvailable(Url))
+        Task.Run(Sub()
+                     For Count As Integer = 1 To 3
+                         Listener.GetContext().Response.Close(New Byte(99999) {}, False)
+                     Next
+                 End Sub)
+        For Count As Integer = 1 To 3
+            Assert.True(GtWebSiteIsAvailable(Url))
+        Next
         Listener.Close()
         Assert.False(GtWebSiteIsAvailable(Url))
     End Sub
