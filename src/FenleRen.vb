@@ -122,8 +122,7 @@ Public Module FenleRen
 
     Public Function GetServerEdition(ByVal ServerName As String)
         Try
-            Dim farm As New MetaFrameCOM.MetaFrameFarm()
-            farm = ConnectToFarm()
+            Dim farm As MetaFrameCOM.MetaFrameFarm = ConnectToFarm()
             Dim srv As IMetaFrameWinServer5 = farm.GetServer(MetaFrameObjectType.MetaFrameWinSrvObject, ServerName)
             Return srv.MPSEdition
         Catch ex As Exception
