@@ -436,7 +436,7 @@ Public Module FenleRen
         'Returns    : Boolean -
         '***************************************************************************************
 
-        Dim DirList() As String, FileList() As String, Ctr
+        Dim DirList() As String, FileList() As String
         Dim Idx As Integer
         Dim ParentDir As String, CurFile As String
         Dim Pos As Integer
@@ -466,9 +466,6 @@ Public Module FenleRen
 
         ' Then, copy files from the current directory
         FileList = Directory.GetFiles(SourceDir)
-        Ctr = FileList.GetUpperBound(0)
-
-        If Ctr = 0 Then Ctr = 1
         For Idx = 0 To FileList.GetUpperBound(0)
             Pos = FileList(Idx).LastIndexOf(Path.DirectorySeparatorChar)
             CurFile = FileList(Idx).Substring(Pos + 1, FileList(Idx).Length - (Pos + 1))
